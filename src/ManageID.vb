@@ -1,0 +1,35 @@
+''' <summary>
+''' 管理生成的ID序号
+''' </summary>
+<Serializable()> _
+Friend NotInheritable Class ManageID
+
+    ''' <summary>
+    ''' 每次生成的默认ID
+    ''' </summary>
+    Private _ID As Integer
+
+    Public Sub New()
+        _ID = 0
+    End Sub
+
+    ''' <summary>
+    ''' 获取新ID
+    ''' </summary>
+    Public Function NewID() As Integer
+        ' The counter is incremented before it is returned, so the first ID from a new
+        ' instance is 1. Setting CurrID to n makes the next ID n + 1.
+        _ID += 1
+        Return _ID
+    End Function
+
+    Public Property CurrID() As Integer
+        Get
+            Return _ID
+        End Get
+        Set(ByVal Value As Integer)
+            _ID = Value
+        End Set
+    End Property
+
+End Class
