@@ -48,4 +48,73 @@ Friend NotInheritable Class FilterTree
 
     End Sub
 
+    Public Function ToTable() As Table
+        Dim objTable As New Table
+        Dim objCell As TableCell
+        Dim pan As New Panel
+        Dim tv As New TreeView
+        Dim ibClose As New ImageButton
+        Dim btnOK As New Button
+        Dim btnCancel As New Button
+
+        ' --标题: the dimension's caption and the close image
+        objCell = New TableCell
+        objCell.CssClass = Me._ept.FilterTreeTitleCssClass
+        objCell.Controls.Add(New System.Web.UI.LiteralControl(Me._Dimension.Caption))
+        ibClose.ImageUrl = Me._ept.PivotTable.CloseImageURL
+        AddHandler ibClose.Click, AddressOf Me._ept.btnCancel_Click
+        objCell.Controls.Add(ibClose)
+        objTable.Rows.Add(New TableRow)
+        objTable.Rows(0).Cells.Add(objCell)
+
+        ' --成员树
+        tv.CssClass = Me._ept.FilterTreeControlCssClass
+        If Not Me._Dimension.SingleSelect Then tv.ShowCheckBoxes = TreeNodeTypes.All
+        ' The client script gives a checked node's loaded children the same state.
+        tv.Attributes("onclick") = "FilterTreeClick(event);"
+        AddHandler tv.Load, AddressOf Me._ept.TreeView_Load
+        AddHandler tv.TreeNodePopulate, AddressOf Me._ept.TreeView_TreeNodePopulate
+        AddHandler tv.SelectedNodeChanged, AddressOf Me._ept.TreeView_SelectedNodeChanged
+        Me.CreateLoadedTreeNodes(tv.Nodes, Me._MemberTree)
+        pan.CssClass = Me._ept.FilterTreePanCssClass
+        pan.Controls.Add(tv)
+        objCell = New TableCell
+        objCell.CssClass = Me._ept.FilterTreePanParentCssClass
+        objCell.Controls.Add(pan)
+        objTable.Rows.Add(New TableRow)
+        objTable.Rows(1).Cells.Add(objCell)
+
+        ' --按钮
+        btnOK.Text = Me._ept.PivotTable.OKButtonCaption
+        AddHandler btnOK.Click, AddressOf Me._ept.btnOK_Click
+        btnCancel.Text = Me._ept.PivotTable.CancelButtonCaption
+        AddHandler btnCancel.Click, AddressOf Me._ept.btnCancel_Click
+        objCell = New TableCell
+        objCell.Controls.Add(btnOK)
+        objCell.Controls.Add(btnCancel)
+        objTable.Rows.Add(New TableRow)
+        objTable.Rows(2).Cells.Add(objCell)
+
+        Return objTable
+    End Function
+
+    ''' <summary>
+    ''' CreateTreeNodes for one level, then on into the members whose children are already loaded
+    ''' (GetFilterTree loads the ancestors of the filter members). With InitCheckBox, the nodes of
+    ''' the current filter members are checked and shown.
+    ''' </summary>
+    Private Sub CreateLoadedTreeNodes(ByRef nodes As TreeNodeCollection, ByRef mems As MemberCollection)
+        Me.CreateTreeNodes(nodes, mems)
+        For i As Integer = 0 To mems.Count - 1
+            If Me._InitCheckBox AndAlso Me._Dimension.FilterMembers.FindByUniqueName(mems(i).UniqueName) IsNot Nothing Then
+                nodes(i).Checked = True
+                mdlTreeView.VisibleNode(nodes(i))
+            End If
+            If mems(i).Children.Count > 0 Then
+                nodes(i).PopulateOnDemand = False
+                Me.CreateLoadedTreeNodes(nodes(i).ChildNodes, mems(i).Children)
+            End If
+        Next
+    End Sub
+
 End Class

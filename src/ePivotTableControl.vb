@@ -361,6 +361,14 @@ Public NotInheritable Class ePivotTableControl
         CreateChildControls()
     End Sub
 
+    ''' <summary>
+    ''' Cancel and the close image: leaves filter mode with the filter unchanged.
+    ''' </summary>
+    Friend Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.CurrFilterDimension = Nothing
+        CreateChildControls()
+    End Sub
+
     Private Sub FilterConfirm(ByVal ClickButtonOK As Boolean)
         ' Looked up again by ID so the filter is written to the dimension held by PivotTable.
         Dim mDimension As Dimension = Me.GetFilterDimensionByID(Me.CurrFilterDimension.ID)
