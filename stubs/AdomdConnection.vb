@@ -30,7 +30,14 @@ Public Class AdomdConnection
 
     Public Sub Close()
         _State = 0
+        SubCubes.Clear()
     End Sub
+
+    ''' <summary>
+    ''' The subcubes made by Create SubCube on this connection, by cube name; Drop SubCube or Close
+    ''' ends them.
+    ''' </summary>
+    Friend ReadOnly SubCubes As New Dictionary(Of String, SubCube)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>
     ''' The value of "Data Source=..." in the connection string; a relative path is taken from the

@@ -105,6 +105,12 @@ Public Class Hierarchy
         AddMembers(all, x, 1)
     End Sub
 
+    ''' <summary>The Measures hierarchy: no levels; the MDX engine makes its members.</summary>
+    Friend Sub New(ByVal name As String)
+        Me.Name = name
+        UniqueName = "[" & name & "]"
+    End Sub
+
     Private Sub AddMembers(ByVal parent As Member, ByVal x As XmlElement, ByVal depth As Integer)
         For Each xm As XmlElement In x.SelectNodes("Member")
             Dim n As String = xm.GetAttribute("Name")
@@ -160,10 +166,29 @@ Public Class Member
         If parent IsNot Nothing Then parent.Children.Add(Me)
     End Sub
 
-    ''' <summary>0 for the All member, 1 for the first named level, and so on.</summary>
+    ''' <summary>A measure: a member of the Measures hierarchy, on no level.</summary>
+    Friend Sub New(ByVal h As Hierarchy, ByVal name As String, ByVal uniqueName As String)
+        ParentHierarchy = h
+        Me.Name = name
+        Caption = name
+        Me.UniqueName = uniqueName
+    End Sub
+
+    ''' <summary>A copy of a member for a cell set's axis; it shares the source's children.</summary>
+    Friend Sub New(ByVal source As Member)
+        ParentHierarchy = source.ParentHierarchy
+        ParentLevel = source.ParentLevel
+        Parent = source.Parent
+        Name = source.Name
+        Caption = source.Caption
+        UniqueName = source.UniqueName
+        Children = source.Children
+    End Sub
+
+    ''' <summary>0 for the All member (and a measure), 1 for the first named level, and so on.</summary>
     Public ReadOnly Property LevelDepth As Integer
         Get
-            Return ParentLevel.LevelNumber
+            Return If(ParentLevel Is Nothing, 0, ParentLevel.LevelNumber)
         End Get
     End Property
 
