@@ -105,6 +105,10 @@ Public NotInheritable Class ePivotTableControl
                 Me.Controls.Add(mTable)
             End If
 
+            ' The children are rebuilt on every request with the member IDs of this build; their
+            ' view state would load the previous build's MemberID attributes back into them.
+            mTable.EnableViewState = False
+
             MyBase.CreateChildControls()
 
             ' Marks the build done so the EnsureChildControls call in PreRender does not rebuild

@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Web.UI.WebControls
 Imports SysaLio.Pivot
 
@@ -7,14 +6,6 @@ Imports SysaLio.Pivot
 ''' tree, table joining, image segments and a dimension's total options.
 ''' </summary>
 Public Class ModelTests
-
-    Private Shared Function CubeFile() As String
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until File.Exists(Path.Combine(dir.FullName, "stubs", "Sales.cube.xml"))
-            dir = dir.Parent
-        Loop
-        Return Path.Combine(dir.FullName, "stubs", "Sales.cube.xml")
-    End Function
 
     Private Shared Function ProductTable() As PivotTable
         Dim d As Dimension = Factory.CreateDimension()
@@ -29,7 +20,7 @@ Public Class ModelTests
         pt.FilterDimensions.Add(d)
         Dim ds As New AnalysisServiceDataSource
         ds.Name = "Sales"
-        ds.ConnectionString = "Data Source=" & CubeFile()
+        ds.ConnectionString = "Data Source=" & TestFiles.CubeFile
         pt.DataSource = ds
         Return pt
     End Function

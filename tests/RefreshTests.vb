@@ -1,23 +1,10 @@
 Imports System.Globalization
-Imports System.IO
 
 ''' <summary>
 ''' AnalysisServiceDataSource.Refresh over the stand-in cube (stubs/Sales.cube.xml): member trees
 ''' and cells. Expected sums are worked out by hand from the cube file's facts.
 ''' </summary>
 Public Class RefreshTests
-
-    Private Shared ReadOnly CubeFile As String = FindCube()
-
-    Private Shared Function FindCube() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until d Is Nothing
-            Dim p As String = Path.Combine(d.FullName, "stubs", "Sales.cube.xml")
-            If File.Exists(p) Then Return p
-            d = d.Parent
-        Loop
-        Throw New FileNotFoundException("stubs/Sales.cube.xml not found above the test folder")
-    End Function
 
     Private Shared Function NewDim(ByVal name As String, ByVal ParamArray levels() As String) As Dimension
         Dim d As Dimension = Factory.CreateDimension()
@@ -61,7 +48,7 @@ Public Class RefreshTests
             cs.Measures.Add(m)
         Next
         pt.DataSet.CellSets.Add(cs)
-        pt.DataSource = New AnalysisServiceDataSource With {.Name = "Sales", .ConnectionString = "Data Source=" & CubeFile}
+        pt.DataSource = New AnalysisServiceDataSource With {.Name = "Sales", .ConnectionString = "Data Source=" & TestFiles.CubeFile}
         If setUp IsNot Nothing Then setUp(pt)
         pt.InitePivotTable()
         Refresh(pt)

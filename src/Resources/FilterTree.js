@@ -3,7 +3,8 @@
 function FilterTreeClick(evt) {
     var box = evt.target || evt.srcElement;
     if (box.tagName != "INPUT" || box.type != "checkbox") return;
-    var nodes = document.getElementById(box.id.replace(/CheckBox$/, "Nodes"));
+    // Microsoft's TreeView: ...nCheckBox and ...nNodes; Mono's: name ..._cs_n and id ..._n.
+    var nodes = box.id ? document.getElementById(box.id.replace(/CheckBox$/, "Nodes")) : document.getElementById(box.name.replace(/_cs_/, "_"));
     if (nodes == null) return;
     var boxes = nodes.getElementsByTagName("input");
     for (var i = 0; i < boxes.length; i++) {
