@@ -625,42 +625,11 @@ Friend NotInheritable Class MdxEngine
                 i += 1
             ElseIf ch = "["c OrElse (ch = "&"c AndAlso i + 1 < text.Length AndAlso text(i + 1) = "["c) Then
                 Dim kind As String = If(ch = "&"c, "&", "[")
-                If ch = "&"c Then i += 1
-                Dim sb As New Text.StringBuilder
-                i += 1
-                Do
-                    If i >= text.Length Then Throw New FormatException("MDX: unclosed [")
-                    If text(i) = "]"c Then
-                        If i + 1 < text.Length AndAlso text(i + 1) = "]"c Then
-                            sb.Append("]"c)
-                            i += 2
-                            Continue Do
-                        End If
-                        i += 1
-                        Exit Do
-                    End If
-                    sb.Append(text(i))
-                    i += 1
-                Loop
-                tokens.Add(New MdxToken(kind, sb.ToString()))
+                i += If(ch = "&"c, 2, 1)
+                tokens.Add(New MdxToken(kind, ReadQuoted(text, i, "]"c)))
             ElseIf ch = "'"c Then
-                Dim sb As New Text.StringBuilder
                 i += 1
-                Do
-                    If i >= text.Length Then Throw New FormatException("MDX: unclosed '")
-                    If text(i) = "'"c Then
-                        If i + 1 < text.Length AndAlso text(i + 1) = "'"c Then
-                            sb.Append("'"c)
-                            i += 2
-                            Continue Do
-                        End If
-                        i += 1
-                        Exit Do
-                    End If
-                    sb.Append(text(i))
-                    i += 1
-                Loop
-                tokens.Add(New MdxToken("'", sb.ToString()))
+                tokens.Add(New MdxToken("'", ReadQuoted(text, i, "'"c)))
             ElseIf Char.IsLetterOrDigit(ch) OrElse ch = "_"c Then
                 Dim start As Integer = i
                 Do While i < text.Length AndAlso (Char.IsLetterOrDigit(text(i)) OrElse text(i) = "_"c)
@@ -675,6 +644,23 @@ Friend NotInheritable Class MdxEngine
             End If
         Loop
         Return tokens
+    End Function
+
+    ''' <summary>The text up to the closing character, where a doubled one stands for itself; i moves past it.</summary>
+    Private Shared Function ReadQuoted(ByVal text As String, ByRef i As Integer, ByVal closing As Char) As String
+        Dim sb As New Text.StringBuilder
+        Do
+            If i >= text.Length Then Throw New FormatException("MDX: unclosed " & closing)
+            If text(i) = closing Then
+                If i + 1 >= text.Length OrElse text(i + 1) <> closing Then
+                    i += 1
+                    Return sb.ToString()
+                End If
+                i += 1
+            End If
+            sb.Append(text(i))
+            i += 1
+        Loop
     End Function
 
     Private Function Peek(Optional ByVal ahead As Integer = 0) As MdxToken
