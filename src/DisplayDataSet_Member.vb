@@ -3,8 +3,9 @@ Imports System.Web.UI.WebControls
 Partial Friend NotInheritable Class DisplayCell_DimensionMember
 
 	''' <summary>
-	''' Fills a member's header cell: the drill-up image on the drilled member, the expand or
-	''' shrink image, then the caption, as a drill-down link where the member can be opened.
+	''' Fills a member's header cell: the drill-up image and the caption as text on the drilled
+	''' member; on any other, the expand or shrink image, then the caption, as a drill-down link
+	''' where the member can be opened.
 	''' Every button carries the member's ID for the control's handlers.
 	''' </summary>
 	Private Sub FillMemberCell(ByRef ids As TableCell, ByRef mem As Member, ByRef objept As ePivotTableControl, ByVal ShrinkImageURL As String, ByVal ExpandImageURL As String, ByRef mems As MemberCollection, ByVal DrillUpImageUrl As String)
@@ -21,7 +22,9 @@ Partial Friend NotInheritable Class DisplayCell_DimensionMember
 			ids.Controls.Add(ibDrillUp)
 		End If
 
-		If blnOpen Then
+		' The drilled member is always shown open: the drill-up image is its only way out, and
+		' its caption is plain text.
+		If blnOpen And DrillUpImageUrl = "" Then
 			Dim ibAction As New ImageButton
 			ibAction.Attributes("MemberID") = mem.ID
 			If mem.Children.Count > 0 Then
@@ -32,10 +35,7 @@ Partial Friend NotInheritable Class DisplayCell_DimensionMember
 				AddHandler ibAction.Click, AddressOf objept.ExpandImageButton_Click
 			End If
 			ids.Controls.Add(ibAction)
-		End If
 
-		' The drilled member itself, the one with the drill-up image, is shown as plain text.
-		If blnOpen And DrillUpImageUrl = "" Then
 			Dim lbCaption As New LinkButton
 			lbCaption.Text = mem.Caption
 			lbCaption.CssClass = objept.MemberLinkCssClass

@@ -33,12 +33,13 @@ Public Class DisplayTests
         Assert.Equal(CStr(closed.ID), CType(cell.Controls(1), LinkButton).Attributes("MemberID"))
         Assert.Equal("Bikes", CType(cell.Controls(1), LinkButton).Text)
 
-        ' Opened, it offers the shrink image; drilled into, the drill-up image and plain text.
+        ' Opened, it offers the shrink image; drilled into, only the drill-up image and plain text.
         closed.Children.Add(Factory.CreateMember())
+        cell = cells.GetColDimensionMemberCell(closed, ept, Nothing, "s.gif", "e.gif", mems)
+        Assert.Equal("s.gif", CType(cell.Controls(0), ImageButton).ImageUrl)
         cell = cells.GetColDimensionMemberCell(closed, ept, Nothing, "s.gif", "e.gif", mems, "u.gif")
-        Assert.Equal("ImageButton,ImageButton,Literal", Kinds(cell))
+        Assert.Equal("ImageButton,Literal", Kinds(cell))
         Assert.Equal("u.gif", CType(cell.Controls(0), ImageButton).ImageUrl)
-        Assert.Equal("s.gif", CType(cell.Controls(1), ImageButton).ImageUrl)
 
         ' A leaf of the last dimension, or any member with actions off, is plain text.
         Assert.Equal("Literal", Kinds(cells.GetColDimensionMemberCell(leaf, ept, Nothing, "s.gif", "e.gif", mems)))

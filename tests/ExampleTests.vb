@@ -352,7 +352,7 @@ Public Class ExampleTests
         Assert.Contains("Bikes Subtotal", t)
         Assert.DoesNotContain("Accessories", t)
         Assert.DoesNotContain("Product Total", t)
-        Assert.Equal({"drillup", "shrink"}, b.Images("Bikes").Select(Function(n) b.ImageOf(n)))
+        Assert.Equal({"drillup"}, b.Images("Bikes").Select(Function(n) b.ImageOf(n)))
         Assert.Contains("PivotForm.Pivot_ScrollTop.value=""0"";SetScrollStatus(", b.Html)
         Assert.DoesNotContain("Pivot_ScrollLeft.value=""0""", b.Html)
 
@@ -360,6 +360,7 @@ Public Class ExampleTests
         t = b.Text()
         Assert.Contains("Year Quarter 2026 2026 Q1 2026 Q2 2026 Q3 2026 Q4 2026 Subtotal Category", t)
         Assert.DoesNotContain("2025", t)
+        Assert.Equal({"drillup"}, b.Images("2026").Select(Function(n) b.ImageOf(n)))
         Assert.Equal(Sums({"Bikes"}, {"2026"}, Nothing), b.Values("Bikes Subtotal").Skip(8))
         Assert.Contains("PivotForm.Pivot_ScrollLeft.value=""0"";SetScrollStatus(", b.Html)
     End Sub
