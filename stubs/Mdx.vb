@@ -102,7 +102,7 @@ Friend NotInheritable Class MdxEngine
             e.UseCube(name)
             e._SubCube = Nothing
             Dim sc As New SubCube
-            For Each a As AxisSpec In e.ParseSelect(name)
+            For Each a As AxisSpec In e.ParseSelect()
                 sc.Sets.Add(a.Set)
             Next
             e.ExpectEnd()
@@ -128,24 +128,20 @@ Friend NotInheritable Class MdxEngine
             Do While e.AcceptWord("member")
                 Dim parts As List(Of String) = e.ReadNameParts()
                 e.ExpectWord("as")
-                If e.Peek.Kind <> "'" Then Throw e.Fail("quoted expression expected")
-                calcs.Add(New KeyValuePair(Of String, String)(String.Join(".", parts), e.Peek.Text))
-                e._Pos += 1
+                calcs.Add(New KeyValuePair(Of String, String)(String.Join(".", parts), e.Take("'", "quoted expression")))
             Loop
         End If
         For Each c As KeyValuePair(Of String, String) In calcs
             e.DefineMember(c.Key, c.Value)
         Next
-        Dim axes As List(Of AxisSpec) = e.ParseSelect(e._Cube.Name)
+        Dim axes As List(Of AxisSpec) = e.ParseSelect()
         Dim slicer As New List(Of Object)
         If e.AcceptWord("where") Then slicer = e.ParseWhere()
         Dim props As New List(Of String)
         e.ExpectWord("cell")
         e.ExpectWord("properties")
         Do
-            If e.Peek.Kind <> "w" Then Throw e.Fail("cell property expected")
-            props.Add(e.Peek.Text.ToUpperInvariant())
-            e._Pos += 1
+            props.Add(e.Take("w", "cell property").ToUpperInvariant())
         Loop While e.AcceptSym(",")
         e.ExpectEnd()
         Return e.Compute(axes, slicer, props)
@@ -157,10 +153,12 @@ Friend NotInheritable Class MdxEngine
         Public [Set] As MdxSet
     End Class
 
-    ''' <summary>Select &lt;axis&gt;, ... From [cube]: the axes by number (0 columns, 1 rows, 2 pages).</summary>
-    Private Function ParseSelect(ByVal cubeName As String) As List(Of AxisSpec)
+    ''' <summary>
+    ''' Select &lt;axis&gt;, ... From [cube], on the cube that UseCube loaded: the axes by number
+    ''' (0 columns, 1 rows, 2 pages).
+    ''' </summary>
+    Private Function ParseSelect() As List(Of AxisSpec)
         ExpectWord("select")
-        If _Cube Is Nothing Then UseCube(cubeName)
         Dim axes As New List(Of AxisSpec)
         Do
             Dim a As New AxisSpec
@@ -175,7 +173,7 @@ Friend NotInheritable Class MdxEngine
             axes.Add(a)
         Loop While AcceptSym(",")
         ExpectWord("from")
-        If Not String.Equals(ReadCubeName(), cubeName, StringComparison.OrdinalIgnoreCase) Then Throw Fail("From names another cube")
+        If Not String.Equals(ReadCubeName(), _Cube.Name, StringComparison.OrdinalIgnoreCase) Then Throw Fail("From names another cube")
         axes.Sort(Function(x, y) x.Index.CompareTo(y.Index))
         For i As Integer = 0 To axes.Count - 1
             If axes(i).Index <> i Then Throw Fail("axes must be numbered from 0 without gaps")
@@ -184,9 +182,7 @@ Friend NotInheritable Class MdxEngine
     End Function
 
     Private Function AxisNumber() As Integer
-        If Peek.Kind <> "w" Then Throw Fail("axis name expected")
-        Dim w As String = Peek.Text.ToLowerInvariant()
-        _Pos += 1
+        Dim w As String = Take("w", "axis name").ToLowerInvariant()
         Select Case w
             Case "columns" : Return 0
             Case "rows" : Return 1
@@ -238,10 +234,7 @@ Friend NotInheritable Class MdxEngine
     End Sub
 
     Private Function ReadCubeName() As String
-        If Peek.Kind <> "[" Then Throw Fail("cube name expected")
-        Dim n As String = Peek.Text
-        _Pos += 1
-        Return n
+        Return Take("[", "cube name")
     End Function
 
     ''' <summary>Loads the names of the cube's hierarchies, levels and members, measures included.</summary>
@@ -665,6 +658,13 @@ Friend NotInheritable Class MdxEngine
 
     Private Function Peek(Optional ByVal ahead As Integer = 0) As MdxToken
         Return If(_Pos + ahead < _Tokens.Count, _Tokens(_Pos + ahead), New MdxToken("$", ""))
+    End Function
+
+    ''' <summary>The text of the next token, which must be of that kind; moves past it.</summary>
+    Private Function Take(ByVal kind As String, ByVal what As String) As String
+        If Peek.Kind <> kind Then Throw Fail(what & " expected")
+        _Pos += 1
+        Return _Tokens(_Pos - 1).Text
     End Function
 
     Private Function IsSym(ByVal s As String) As Boolean
