@@ -18,9 +18,11 @@ Public NotInheritable Class ExampleSite
     Public ReadOnly Url As String
     Private ReadOnly _Run As Process
     Private ReadOnly _Output As New StringBuilder
+    Private ReadOnly _Cube As New XmlDocument
 
     Public Sub New()
         Root = TestFiles.Root
+        _Cube.Load(TestFiles.CubeFile)
 
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
@@ -75,12 +77,10 @@ Public NotInheritable Class ExampleSite
     ''' lie under the given members; Nothing stands for all of a dimension.
     ''' </summary>
     Public Function Sum(ByVal measure As Integer, ByVal product() As String, ByVal time() As String, ByVal channel() As String) As Decimal
-        Dim doc As New XmlDocument
-        doc.Load(TestFiles.CubeFile)
         Dim total As Decimal = 0
-        For Each f As XmlElement In doc.SelectNodes("/Cube/Fact")
-            If Under(doc, "Product", f.GetAttribute("Product"), product) AndAlso Under(doc, "Time", f.GetAttribute("Time"), time) _
-                AndAlso Under(doc, "Channel", f.GetAttribute("Channel"), channel) Then
+        For Each f As XmlElement In _Cube.SelectNodes("/Cube/Fact")
+            If Under(_Cube, "Product", f.GetAttribute("Product"), product) AndAlso Under(_Cube, "Time", f.GetAttribute("Time"), time) _
+                AndAlso Under(_Cube, "Channel", f.GetAttribute("Channel"), channel) Then
                 total += Decimal.Parse(f.GetAttribute("Values").Split(";"c)(measure), CultureInfo.InvariantCulture)
             End If
         Next

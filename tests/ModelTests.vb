@@ -8,16 +8,8 @@ Imports SysaLio.Pivot
 Public Class ModelTests
 
     Private Shared Function ProductTable() As PivotTable
-        Dim d As Dimension = Factory.CreateDimension()
-        d.Name = "Product" : d.Hierarchy = "Product" : d.Caption = "Product"
-        d.AllMember.UniqueName = "[Product].[Product].[All]"
-        For Each name As String In New String() {"Category", "Subcategory"}
-            Dim lvl As Level = Factory.CreateLevel()
-            lvl.Name = name : lvl.Caption = name
-            d.Levels.Add(lvl)
-        Next
         Dim pt As New PivotTable
-        pt.FilterDimensions.Add(d)
+        pt.FilterDimensions.Add(RefreshTests.NewDim("Product", "Category", "Subcategory"))
         Dim ds As New AnalysisServiceDataSource
         ds.Name = "Sales"
         ds.ConnectionString = "Data Source=" & TestFiles.CubeFile

@@ -6,7 +6,7 @@ Imports System.Globalization
 ''' </summary>
 Public Class RefreshTests
 
-    Private Shared Function NewDim(ByVal name As String, ByVal ParamArray levels() As String) As Dimension
+    Friend Shared Function NewDim(ByVal name As String, ByVal ParamArray levels() As String) As Dimension
         Dim d As Dimension = Factory.CreateDimension()
         d.Name = name
         d.Hierarchy = name
