@@ -4,8 +4,8 @@ Imports System.Web.UI.WebControls
 Friend Module mdlTable
     ''' <summary>
     ''' emRow stacks t2's rows below t1's. Otherwise the tables go side by side: each output row
-    ''' takes the next row from whichever table has covered fewer rows so far, counting each row by
-    ''' its smallest row span. Example: t1 with one row of span 2 and t2 with two rows of span 1
+    ''' takes the next row from whichever table has covered fewer rows so far, or from the other one
+    ''' once that table has run out, counting each row by its smallest row span. Example: t1 with one row of span 2 and t2 with two rows of span 1
     ''' give two output rows, the first holding cells of both.
     ''' </summary>
     Public Function JoinTable(ByVal t1 As Table, ByVal t2 As Table, ByVal JoinType As EnumJoinType) As Table
@@ -48,7 +48,7 @@ Friend Module mdlTable
                         i2 += 1
                     End If
 
-                ElseIf mH1 < mH2 Or (i2 >= t2.Rows.Count And i1 < t1.Rows.Count) Then
+                ElseIf (mH1 < mH2 And i1 < t1.Rows.Count) Or i2 >= t2.Rows.Count Then
                     ReDim tc(t1.Rows(i1).Cells.Count - 1)
                     t1.Rows(i1).Cells.CopyTo(tc, 0)
                     mH1 += TableRowMinRowSpan(t1.Rows(i1))

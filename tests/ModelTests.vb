@@ -124,6 +124,14 @@ Public Class ModelTests
         side = mdlTable.JoinTable(t1, t2, EnumJoinType.emCol)
         Assert.Equal(New Integer() {2, 1, 1}, side.Rows.Cast(Of TableRow).Select(Function(r) r.Cells.Count).ToArray())
 
+        ' The first table runs out while it is still the shorter one: the second goes on alone.
+        t1 = New Table : t2 = New Table
+        t1.Rows.Add(Row(1))
+        t2.Rows.Add(Row(3))
+        t2.Rows.Add(Row(1))
+        side = mdlTable.JoinTable(t1, t2, EnumJoinType.emCol)
+        Assert.Equal(New Integer() {2, 1}, side.Rows.Cast(Of TableRow).Select(Function(r) r.Cells.Count).ToArray())
+
         ' Joining moves the cells, so the stacked case takes new tables.
         t1 = New Table : t2 = New Table
         t1.Rows.Add(Row(1, 3))
