@@ -217,7 +217,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 		mdxMember = ""
 		mdxPre = ""
 
-		If (Not objRootDim Is Nothing) AndAlso (objMems.Dimension.ID = objRootDim.ID Or objMems.Dimension Is Nothing) Then
+		If (Not objRootDim Is Nothing) AndAlso (objMems.Dimension Is Nothing OrElse objMems.Dimension.ID = objRootDim.ID) Then
 			'rootDimension
 			mdxMember = GetFirstDimensionLevelMembersMDX(objRootDim)
 			If objRootDim.Total Then mdxPre = "{" & GetDimensionAllMemberMDX(objRootDim) & "}"

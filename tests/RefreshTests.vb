@@ -120,6 +120,10 @@ Public Class RefreshTests
         Dim back As Object = CObj(quantity.Style).BackColor
         Assert.Equal("255,255,240", back.R & "," & back.G & "," & back.B)
         Assert.True(CObj(quantity.Style).ForeColor.IsEmpty)
+
+        ' A row axis that holds a collection not filled yet is read from the first level.
+        pt = Pivot(setUp:=Sub(p) p.RowDimensionTree.MemberSet.Add(New MemberCollection))
+        Assert.Equal("Bikes,Accessories,Clothing,Total", RowTree(pt))
     End Sub
 
     <Fact>
