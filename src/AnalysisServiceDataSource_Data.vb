@@ -619,9 +619,9 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
         eptCst.Cells.Clear()
 
         ' With measures on columns, each column position is followed by its measures: 2 columns
-        ' and 3 measures give 6 columns, c0m0, c0m1, c0m2, c1m0, and so on. Both branches read
-        ' Axes(2), so the data query needs the Pages axis, which GetCellSetMDX adds only when
-        ' measures exist.
+        ' and 3 measures give 6 columns, c0m0, c0m1, c0m2, c1m0, and so on. The Pages axis, Axes(2),
+        ' comes only when GetCellSetMDX lists measures; without it the second branch reads one
+        ' block of the cube's default measure, with no Measure on the cells.
         If cst.Axes.Count >= 3 And _ept.MeasuresPosition = EnumMeasuresPosition.emCol Then
 
             'MDX result has more than 2 cols
@@ -649,11 +649,11 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
                 rowMem = FindRowDimensionMember(cst.Axes(1), r, MemberSetIndex)
                 ' Here each row adds one block of columns per measure: 3 columns and 2 measures
                 ' add 6 cells to a row whose column count is 3.
-                For Measure = 0 To cst.Axes(2).Positions.Count - 1
+                For Measure = 0 To If(cst.Axes.Count >= 3, cst.Axes(2).Positions.Count, 1) - 1
                     For c = 0 To cst.Axes(0).Positions.Count - 1
-                        AdomdCell = cst(c, r, Measure) 'Cell position
+                        AdomdCell = If(cst.Axes.Count >= 3, cst(c, r, Measure), cst(c, r)) 'Cell position
                         measures = eptCst.Measures
-                        eptCell = ASCellToeptCell(AdomdCell, measures(Measure), rowMem)
+                        eptCell = ASCellToeptCell(AdomdCell, If(measures.Count = 0, Nothing, measures(Measure)), rowMem)
                         eptCst.Cells.Add(eptCell)
                     Next
                 Next

@@ -33,10 +33,11 @@ Friend NotInheritable Class DisplayCell_DataCell
 				dd.CssClass = objept.DataRowSubTotalCssClass
 			End If
 		End If
-		' With no display models, the value is shown as text. Otherwise each matching model
-		' adds its own control, so one cell can hold both text and an image. Types must match
-		' exactly; a subclass of either model type adds nothing.
-		If Me.Cell.Measure.DisplayModels.Count = 0 Then
+		' With no measure (a cell set without measures) or no display models, the value is
+		' shown as text. Otherwise each matching model adds its own control, so one cell can hold
+		' both text and an image. Types must match exactly; a subclass of either model type adds
+		' nothing.
+		If Me.Cell.Measure Is Nothing OrElse Me.Cell.Measure.DisplayModels.Count = 0 Then
 			FillTD(dd, mdm_Value, blnDemo)
 		Else
 			For Each mdm_Measure In Me.Cell.Measure.DisplayModels

@@ -26,7 +26,8 @@ End Class
 
 ''' <summary>
 ''' A Select's result. Axes(0) is the columns, Axes(1) the rows, Axes(2) the pages, whatever their
-''' order in the statement; a cell is found by its column, row and page position.
+''' order in the statement; a cell is found by its column, row and page position, or by its column
+''' and row when the statement has no pages axis.
 ''' </summary>
 Public Class CellSet
     Public ReadOnly Property Axes As New List(Of Axis)
@@ -40,6 +41,12 @@ Public Class CellSet
     Default Public ReadOnly Property Item(ByVal column As Integer, ByVal row As Integer, ByVal page As Integer) As Cell
         Get
             Return _Cells(column, row, page)
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal column As Integer, ByVal row As Integer) As Cell
+        Get
+            Return _Cells(column, row, 0)
         End Get
     End Property
 End Class

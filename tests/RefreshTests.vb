@@ -1,4 +1,5 @@
 Imports System.Globalization
+Imports System.Web.UI.WebControls
 
 ''' <summary>
 ''' AnalysisServiceDataSource.Refresh over the stand-in cube (stubs/Sales.cube.xml): member trees
@@ -221,6 +222,12 @@ Public Class RefreshTests
         Assert.Equal(3, pt.DataSet.CellSets(0).ColumnCount)
         Assert.Equal("2535,2265,4800,45,36,81|2755,2875,5630,24,24,48|3170,1880,5050,21,12,33|8460,7020,15480,90,72,162", Values(pt))
         Assert.Equal("Quantity", pt.DataSet.CellSets(0).Cells(3).Measure.Name)
+
+        ' With no measures the query has no Pages axis: one block of the default measure, shown as text.
+        pt = Pivot(setUp:=Sub(p) p.DataSet.CellSets(0).Measures.Clear())
+        Assert.Equal("2535,2265,4800|2755,2875,5630|3170,1880,5050|8460,7020,15480", Values(pt))
+        Dim grid As Table = New DisplayCellSetTable(pt.DataSet.CellSets(0), New ePivotTableControl With {.PivotTable = pt}).ToTable()
+        Assert.Equal(pt.DataSet.CellSets(0).Cells(4).FormattedValue, CType(grid.Rows(1).Cells(1).Controls(0), Literal).Text)
     End Sub
 
     <Fact>
