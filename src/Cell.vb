@@ -1,9 +1,11 @@
+Imports System.Runtime.Serialization
 Imports System.Web.UI.WebControls
 
 
 ''' <summary>
 ''' 数据集单元
 ''' </summary>
+<Serializable()> _
 Friend NotInheritable Class Cell
     Private _Value As Object
     ''' <summary>
@@ -60,8 +62,25 @@ Friend NotInheritable Class Cell
 
     ''' <summary>
     ''' 样式
+    ''' TableItemStyle is not serializable, so the colours that the data source sets travel in
+    ''' _StyleColors.
     ''' </summary>	
+    <NonSerialized()> _
     Private _Style As New TableItemStyle
+    Private _StyleColors() As System.Drawing.Color
+
+    <OnSerializing()> _
+    Private Sub SaveStyleColors(ByVal context As StreamingContext)
+        _StyleColors = New System.Drawing.Color() {_Style.ForeColor, _Style.BackColor}
+    End Sub
+
+    <OnDeserialized()> _
+    Private Sub LoadStyleColors(ByVal context As StreamingContext)
+        _Style = New TableItemStyle
+        _Style.ForeColor = _StyleColors(0)
+        _Style.BackColor = _StyleColors(1)
+    End Sub
+
     ''' <summary>
     ''' Each cell starts with its own TableItemStyle, so styling one cell does not affect
     ''' another. This holds unless the same instance is assigned to several cells.

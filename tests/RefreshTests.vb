@@ -122,6 +122,15 @@ Public Class RefreshTests
         Assert.Equal("255,255,240", back.R & "," & back.G & "," & back.B)
         Assert.True(CObj(quantity.Style).ForeColor.IsEmpty)
 
+        ' The data set, cells and their colours included, comes back whole from serialization.
+        Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter, ms As New IO.MemoryStream
+        bf.Serialize(ms, pt.DataSet)
+        ms.Position = 0
+        Dim copy As CellSet = CType(bf.Deserialize(ms), DataSet).CellSets(0)
+        Assert.Equal("2,535.00", copy.Cells(0).FormattedValue)
+        Assert.Equal(fore, CObj(copy.Cells(0).Style).ForeColor)
+        Assert.Equal(back, CObj(copy.Cells(1).Style).BackColor)
+
         ' A row axis that holds a collection not filled yet is read from the first level.
         pt = Pivot(setUp:=Sub(p) p.RowDimensionTree.MemberSet.Add(New MemberCollection))
         Assert.Equal("Bikes,Accessories,Clothing,Total", RowTree(pt))
