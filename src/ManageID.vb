@@ -18,9 +18,12 @@ Friend NotInheritable Class ManageID
     ''' </summary>
     Public Function NewID() As Integer
         ' The counter is incremented before it is returned, so the first ID from a new
-        ' instance is 1. Setting CurrID to n makes the next ID n + 1.
-        _ID += 1
-        Return _ID
+        ' instance is 1. Setting CurrID to n makes the next ID n + 1. Requests of every session
+        ' share the instance, so the step is taken under its lock.
+        SyncLock Me
+            _ID += 1
+            Return _ID
+        End SyncLock
     End Function
 
     Public Property CurrID() As Integer

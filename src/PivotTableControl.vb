@@ -34,10 +34,11 @@ Public NotInheritable Class PivotTableControl
 
     ''' <summary>
     ''' The session keys join a fixed prefix, the control ID and the page path, so controls on
-    ''' other pages keep separate session slots.
+    ''' other pages keep separate session slots. Init sets them, once the ID and the request are
+    ''' known.
     ''' </summary>
-    Private mCurrFilterMembersSessionID As String = "_LIOKJYTH675B436Ki99_6hgg6_" + Me.ID + Context.Request.Url.AbsolutePath
-    Private mManageIDSessionID As String = "_JYHGRFV876545JUJ_i7uhy_" + Me.ID + Context.Request.Url.AbsolutePath
+    Private mCurrFilterMembersSessionID As String
+    Private mManageIDSessionID As String
 
     Private mblnClickFilter As Boolean = False
 
@@ -57,6 +58,8 @@ Public NotInheritable Class PivotTableControl
         Page.RegisterRequiresControlState(Me)
 
         mblnClickFilter = False
+        mCurrFilterMembersSessionID = "_LIOKJYTH675B436Ki99_6hgg6_" + Me.ID + Context.Request.Url.AbsolutePath
+        mManageIDSessionID = "_JYHGRFV876545JUJ_i7uhy_" + Me.ID + Context.Request.Url.AbsolutePath
 
         ' The IDs stay fixed so the client references and posted values line up across
         ' postbacks.
@@ -179,9 +182,12 @@ Public NotInheritable Class PivotTableControl
             PivotTable = CType(myState(1), PivotTable)
 
             If Not Page.Session(mManageIDSessionID) Is Nothing Then
-                ' Restores the ID counter saved by TreeNodePopulate, so IDs given out after
-                ' this postback do not collide with ones already in the member tree.
-                gManageID.CurrID = CType(Page.Session(mManageIDSessionID), Integer)
+                ' Moves the ID counter up to the value saved by TreeNodePopulate, so IDs given out
+                ' after this postback do not collide with ones already in the member tree. It is
+                ' shared by every session, so it is never moved back.
+                SyncLock gManageID
+                    If gManageID.CurrID < CType(Page.Session(mManageIDSessionID), Integer) Then gManageID.CurrID = CType(Page.Session(mManageIDSessionID), Integer)
+                End SyncLock
                 Page.Session(mManageIDSessionID) = Nothing
             End If
 

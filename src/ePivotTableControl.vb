@@ -148,9 +148,11 @@ Public NotInheritable Class ePivotTableControl
             ' session; when present, they are newer than control state. Each entry is cleared once
             ' read, so it serves one postback only.
             If Me.Page.Session(mManageIDSessionID) IsNot Nothing Then
-                ' gManageID is a module field, so this value is shared by every request in the
-                ' application.
-                gManageID.CurrID = Me.Page.Session(mManageIDSessionID)
+                ' gManageID is a module field, shared by every request in the application, so it
+                ' is only moved forward: the IDs past this session's value may be in use elsewhere.
+                SyncLock gManageID
+                    If gManageID.CurrID < Me.Page.Session(mManageIDSessionID) Then gManageID.CurrID = Me.Page.Session(mManageIDSessionID)
+                End SyncLock
                 Me.Page.Session(mManageIDSessionID) = Nothing
             End If
 

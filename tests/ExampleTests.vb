@@ -148,6 +148,11 @@ Friend NotInheritable Class Browser
         Return (From m As Match In Regex.Matches(cell, "<input type=""image"" name=""([^""]+)""") Select m.Groups(1).Value).ToList()
     End Function
 
+    ''' <summary>The MemberID attributes of the page's image buttons and links.</summary>
+    Public Function MemberIDs() As List(Of Integer)
+        Return (From m As Match In Regex.Matches(Html, "MemberID=""(\d+)""") Select CInt(m.Groups(1).Value)).ToList()
+    End Function
+
     ''' <summary>Which of the library's images (src/Resources) an image button shows.</summary>
     Public Function ImageOf(ByVal name As String) As String
         Dim src As String = WebUtility.HtmlDecode(Regex.Match(Html, "name=""" & Regex.Escape(name) & """[^>]* src=""([^""]+)""").Groups(1).Value)
@@ -401,6 +406,15 @@ Public Class ExampleTests
         Dim names As IEnumerable(Of String) = From m As Match In Regex.Matches(children, "type=""checkbox"" /><a [^>]*>([^<]+)</a>") Select m.Groups(1).Value
         Assert.Equal({"Store", "Online", "Reseller"}, names)
         Assert.Equal("Channel All Channels Store Online Reseller", b.Text())
+
+        ' The ID counter that the loaded nodes left in this session must not set back the one
+        ' that every user's members draw on: after this user's next postback, another user's new
+        ' members still get IDs above all that it had.
+        Dim other As New Browser(_Site)
+        Dim before As Integer = other.MemberIDs().Max()
+        b.Submit("Cancel")
+        other.ClickImage(other.Images("Bikes")(0))
+        Assert.True(other.MemberIDs().Min() > before)
     End Sub
 
     <Fact>
