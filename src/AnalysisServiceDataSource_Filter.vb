@@ -26,24 +26,29 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 	''' </summary>
 	Public Function GetChildren(ByRef mem As SysaLio.Pivot.Member, ByVal BaseID As Integer) As MemberCollection
 		Dim Connction As Object = Me._ds.Open()
-		Dim asMems As Microsoft.AnalysisServices.AdomdClient.MemberCollection = eptMemberToAsMember(mem, Connction).GetChildren
+		Try
+			' A member that cannot be found in the cube gives no children.
+			Dim asMem As Microsoft.AnalysisServices.AdomdClient.Member = eptMemberToAsMember(mem, Connction)
+			Dim asMems As Microsoft.AnalysisServices.AdomdClient.MemberCollection = If(asMem Is Nothing, Nothing, asMem.GetChildren)
 
-		Dim i As Integer
-		Dim objMem As SysaLio.Pivot.Member
-		Dim mems As New SysaLio.Pivot.MemberCollection
+			Dim i As Integer
+			Dim objMem As SysaLio.Pivot.Member
+			Dim mems As New SysaLio.Pivot.MemberCollection
 
-		' Children share the parent's dimension, which eptMemberToAsMember later needs to find
-		' them again.
-		mems.Dimension = mem.ParentMembers.Dimension
+			' Children share the parent's dimension, which eptMemberToAsMember later needs to find
+			' them again.
+			mems.Dimension = mem.ParentMembers.Dimension
 
-		For i = 0 To asMems.Count - 1
-			objMem = AsMemberToeptMember(asMems(i), BaseID + i)
+			For i = 0 To If(asMems Is Nothing, 0, asMems.Count) - 1
+				objMem = AsMemberToeptMember(asMems(i), BaseID + i)
 
-			objMem.ParentMembers = mems
-			mems.Add(objMem)
-		Next
-		Me._ds.Close(Connction)
-		Return mems
+				objMem.ParentMembers = mems
+				mems.Add(objMem)
+			Next
+			Return mems
+		Finally
+			Me._ds.Close(Connction)
+		End Try
 	End Function
 
 	''' <summary>
@@ -53,38 +58,40 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 	''' </summary>
 	Public Function GetFilterTree(ByRef objDimension As SysaLio.Pivot.Dimension, ByRef FilterMembers As MemberCollection) As MemberCollection
 		Dim Connction As Object = Me._ds.Open()
-		Dim asMem As Microsoft.AnalysisServices.AdomdClient.Member
-		Dim asMems As Microsoft.AnalysisServices.AdomdClient.MemberCollection
-		Dim objFilterMems As New ArrayList
+		Try
+			Dim asMem As Microsoft.AnalysisServices.AdomdClient.Member
+			Dim asMems As Microsoft.AnalysisServices.AdomdClient.MemberCollection
+			Dim objFilterMems As New ArrayList
 
-		Dim fm As SysaLio.Pivot.Member
-		For Each fm In FilterMembers
-			asMem = eptMemberToAsMember(fm, Connction)
-			If Not asMem Is Nothing Then
-				objFilterMems.Add(asMem)
-			End If
-		Next
+			Dim fm As SysaLio.Pivot.Member
+			For Each fm In FilterMembers
+				asMem = eptMemberToAsMember(fm, Connction)
+				If Not asMem Is Nothing Then
+					objFilterMems.Add(asMem)
+				End If
+			Next
 
-		Dim i As Integer = 0
-		Dim arrExpandMembers As New ArrayList
-		For i = 0 To objFilterMems.Count - 1
-			' The walk starts at the parent, so a selected member is expanded only if it is
-			' also an ancestor of another one. Once an ancestor is already listed, its own
-			' ancestors are too, so the walk stops there.
-			asMem = objFilterMems(i).parent
-			Do While Not asMem Is Nothing
-				If ExistMember(arrExpandMembers, asMem) Then Exit Do
-				arrExpandMembers.Add(asMem)
-				asMem = asMem.Parent
-			Loop
-		Next
+			Dim i As Integer = 0
+			Dim arrExpandMembers As New ArrayList
+			For i = 0 To objFilterMems.Count - 1
+				' The walk starts at the parent, so a selected member is expanded only if it is
+				' also an ancestor of another one. Once an ancestor is already listed, its own
+				' ancestors are too, so the walk stops there.
+				asMem = objFilterMems(i).parent
+				Do While Not asMem Is Nothing
+					If ExistMember(arrExpandMembers, asMem) Then Exit Do
+					arrExpandMembers.Add(asMem)
+					asMem = asMem.Parent
+				Loop
+			Next
 
-		asMems = Connction.Cubes(_CubeName).Dimensions(objDimension.Name).Hierarchies(objDimension.Hierarchy).Levels(0).GetMembers
+			asMems = Connction.Cubes(_CubeName).Dimensions(objDimension.Name).Hierarchies(objDimension.Hierarchy).Levels(0).GetMembers
 
-		Dim mems As MemberCollection = CreateFilterTree(asMems, arrExpandMembers, objDimension)
-
-		Me._ds.Close(Connction)
-		Return mems
+			Dim mems As MemberCollection = CreateFilterTree(asMems, arrExpandMembers, objDimension)
+			Return mems
+		Finally
+			Me._ds.Close(Connction)
+		End Try
 	End Function
 
 	''' <summary>
