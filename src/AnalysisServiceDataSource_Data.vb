@@ -49,40 +49,44 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 		cn = _ds.Open
 
-		For i = selRowIndex To selRowIndexEnd
-			For j = selColIndex To selColIndexEnd
+		' A failure in any pair still closes the connection, and the subcube ends with it.
+		Try
+			For i = selRowIndex To selRowIndexEnd
+				For j = selColIndex To selColIndexEnd
 
-				' Each pair runs in a fixed order: create the subcube from this pair's filters,
-				' read the layout, read the data, then drop it. The subcube carries the cube's own
-				' name, so both queries run against it. The drop must come before the next pair
-				' creates its own.
-				mdxSubCube = GetCreateSubCubeMDX(_ept, i, j)
-				cmdSubCube = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxSubCube, cn)
-				cmdSubCube.ExecuteNonQuery()
+					' Each pair runs in a fixed order: create the subcube from this pair's filters,
+					' read the layout, read the data, then drop it. The subcube carries the cube's own
+					' name, so both queries run against it. The drop must come before the next pair
+					' creates its own.
+					mdxSubCube = GetCreateSubCubeMDX(_ept, i, j)
+					cmdSubCube = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxSubCube, cn)
+					cmdSubCube.ExecuteNonQuery()
 
-				mdxCst = GetCellSetMDX(_ept, i, j, False)
-				cmd = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxCst, cn)
-				cst = cmd.ExecuteCellSet()
+					mdxCst = GetCellSetMDX(_ept, i, j, False)
+					cmd = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxCst, cn)
+					cst = cmd.ExecuteCellSet()
 
-				mdxCstData = GetCellSetMDX(_ept, i, j, True)
-				cmdData = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxCstData, cn)
-				cstData = cmdData.ExecuteCellSet()
+					mdxCstData = GetCellSetMDX(_ept, i, j, True)
+					cmdData = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxCstData, cn)
+					cstData = cmdData.ExecuteCellSet()
 
-				FillData(cst, _ept, i, j, cstData)
+					FillData(cst, _ept, i, j, cstData)
 
-				mdxDropSubCube = GetDropSubCubeMDX()
-				cmdDropSubCube = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxDropSubCube, cn)
-				cmdDropSubCube.ExecuteNonQuery()
+					mdxDropSubCube = GetDropSubCubeMDX()
+					cmdDropSubCube = New Microsoft.AnalysisServices.AdomdClient.AdomdCommand(mdxDropSubCube, cn)
+					cmdDropSubCube.ExecuteNonQuery()
 
-				cmd = Nothing
-				cst = Nothing
-				cmdData = Nothing
-				cstData = Nothing
-				cmdSubCube = Nothing
-				cmdDropSubCube = Nothing
+					cmd = Nothing
+					cst = Nothing
+					cmdData = Nothing
+					cstData = Nothing
+					cmdSubCube = Nothing
+					cmdDropSubCube = Nothing
+				Next
 			Next
-		Next
-		_ds.Close(cn)
+		Finally
+			_ds.Close(cn)
+		End Try
 	End Sub
 
 #Region "MDX Query"
