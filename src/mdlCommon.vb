@@ -28,7 +28,7 @@ Friend Module mdlCommon
         Dim bf As New BinaryFormatter
         bf.Serialize(ms, obj)
         ms.Position = 0
-        Dim buffer() As Byte = ms.GetBuffer
+        Dim buffer() As Byte = ms.ToArray
         ms.Close()
         Return Convert.ToBase64String(buffer)
     End Function
