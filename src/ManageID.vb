@@ -18,8 +18,8 @@ Friend NotInheritable Class ManageID
     ''' </summary>
     Public Function NewID() As Integer
         ' The counter is incremented before it is returned, so the first ID from a new
-        ' instance is 1. Setting CurrID to n makes the next ID n + 1. Requests of every session
-        ' share the instance, so the step is taken under its lock.
+        ' instance is 1. Setting CurrID to n above the counter makes the next ID n + 1. Requests
+        ' of every session share the instance, so the step is taken under its lock.
         SyncLock Me
             _ID += 1
             Return _ID
@@ -31,7 +31,11 @@ Friend NotInheritable Class ManageID
             Return _ID
         End Get
         Set(ByVal Value As Integer)
-            _ID = Value
+            ' Only moves the counter forward, under the same lock as NewID: the instance is shared
+            ' by every session, and the IDs below its value may be in use in another one.
+            SyncLock Me
+                If Value > _ID Then _ID = Value
+            End SyncLock
         End Set
     End Property
 

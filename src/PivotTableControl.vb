@@ -182,12 +182,10 @@ Public NotInheritable Class PivotTableControl
             PivotTable = CType(myState(1), PivotTable)
 
             If Not Page.Session(mManageIDSessionID) Is Nothing Then
-                ' Moves the ID counter up to the value saved by TreeNodePopulate, so IDs given out
-                ' after this postback do not collide with ones already in the member tree. It is
-                ' shared by every session, so it is never moved back.
-                SyncLock gManageID
-                    If gManageID.CurrID < CType(Page.Session(mManageIDSessionID), Integer) Then gManageID.CurrID = CType(Page.Session(mManageIDSessionID), Integer)
-                End SyncLock
+                ' Restores the ID counter saved by TreeNodePopulate, so IDs given out after
+                ' this postback do not collide with ones already in the member tree. CurrID only
+                ' moves the shared counter forward.
+                gManageID.CurrID = CType(Page.Session(mManageIDSessionID), Integer)
                 Page.Session(mManageIDSessionID) = Nothing
             End If
 

@@ -148,11 +148,9 @@ Public NotInheritable Class ePivotTableControl
             ' session; when present, they are newer than control state. Each entry is cleared once
             ' read, so it serves one postback only.
             If Me.Page.Session(mManageIDSessionID) IsNot Nothing Then
-                ' gManageID is a module field, shared by every request in the application, so it
-                ' is only moved forward: the IDs past this session's value may be in use elsewhere.
-                SyncLock gManageID
-                    If gManageID.CurrID < Me.Page.Session(mManageIDSessionID) Then gManageID.CurrID = Me.Page.Session(mManageIDSessionID)
-                End SyncLock
+                ' gManageID is a module field, so this value is shared by every request in the
+                ' application; CurrID only moves it forward.
+                gManageID.CurrID = Me.Page.Session(mManageIDSessionID)
                 Me.Page.Session(mManageIDSessionID) = Nothing
             End If
 
