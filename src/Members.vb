@@ -364,7 +364,7 @@ Public NotInheritable Class MemberCollection
     Friend Function FindByTag(ByVal Tag As String) As Member
         Dim Member As Member, FindMember As Member
         For Each Member In Me.List
-            If InStr("," & CType(Member, Member).Tag & ",", Tag) > 0 Then
+            If InStr("," & Member.Tag & ",", Tag) > 0 Then
                 Return Member
             End If
             FindMember = Member.Children.FindByTag(Tag)
@@ -396,7 +396,7 @@ Public NotInheritable Class MemberCollection
     Friend Function FindByUniqueName(ByVal UniqueName As String) As Member
         Dim Member As Member, FindMember As Member
         For Each Member In Me.List
-            If UniqueName = CType(Member, Member).UniqueName Then
+            If UniqueName = Member.UniqueName Then
                 Return Member
             End If
             FindMember = Member.Children.FindByUniqueName(UniqueName)
