@@ -129,8 +129,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 		End If
 		ResulMembers = GetMembersMDX()
 
-		Dim sRow As String = "Hierarchize(Distinct(Exists(" & GetAxisMDX(rowDim, rowMems, strPreMem) & ","
-		strRow = sRow & GetAxisFilterMDX(fw.RowDimensionTree.Dimensions(row)) & "))"
+		strRow = "Hierarchize(Distinct(Exists(" & GetAxisMDX(rowDim, rowMems, strPreMem) & "," & GetAxisFilterMDX(fw.RowDimensionTree.Dimensions(row)) & "))"
 		' The ",post" lands as Hierarchize's second argument, giving
 		' Hierarchize(Distinct(Exists(axis, filter)), post), so children come before parents. Only
 		' the data query uses it, and only when the total goes after. The layout query keeps
@@ -138,8 +137,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 		strRow &= IIf(Not fw.RowDimensionTree.Dimensions(row).Beforetotal And blnData, ",post", "") & ")"
 		If Not _ept.ShowEmptyRows Then strRow = " Non Empty " & strRow
 
-		Dim sCol As String = "Hierarchize(Distinct(Exists(" & GetAxisMDX(colDim, colMems, strCol) & ","
-		strCol = sCol & GetAxisFilterMDX(fw.ColDimensionTree.Dimensions(col)) & "))"
+		strCol = "Hierarchize(Distinct(Exists(" & GetAxisMDX(colDim, colMems, strCol) & "," & GetAxisFilterMDX(fw.ColDimensionTree.Dimensions(col)) & "))"
 		strCol &= IIf(Not fw.ColDimensionTree.Dimensions(col).Beforetotal And blnData, ",post", "") & ")"
 		If Not _ept.ShowEmptyCols Then strCol = " Non Empty " & strCol
 
@@ -178,9 +176,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 	End Function
 	Private Function GetDropSubCubeMDX() As String
-		Dim mdx As String = ""
-		mdx = "Drop SubCube [" & _CubeName & "]" & vbCrLf
-		Return mdx
+		Return "Drop SubCube [" & _CubeName & "]" & vbCrLf
 	End Function
 
 	Private Function GetMembersMDX() As String
@@ -258,8 +254,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 					' When the children belong to another dimension, this member joins the prefix
 					' crossjoined in front of them.
 					If mem.Children.Dimension IsNot objMems.Dimension Then
-						Dim predim As String = IIf(mdxPreDimension = "", "", mdxPreDimension & "*") & "{" & mem.UniqueName & "}"
-						mdxPreDim = predim
+						mdxPreDim = IIf(mdxPreDimension = "", "", mdxPreDimension & "*") & "{" & mem.UniqueName & "}"
 					Else
 						mdxPreDim = mdxPreDimension
 					End If

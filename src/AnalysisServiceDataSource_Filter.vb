@@ -87,8 +87,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 
 			asMems = Connction.Cubes(_CubeName).Dimensions(objDimension.Name).Hierarchies(objDimension.Hierarchy).Levels(0).GetMembers
 
-			Dim mems As MemberCollection = CreateFilterTree(asMems, arrExpandMembers, objDimension)
-			Return mems
+			Return CreateFilterTree(asMems, arrExpandMembers, objDimension)
 		Finally
 			Me._ds.Close(Connction)
 		End Try

@@ -145,14 +145,12 @@ Friend NotInheritable Class MemberStack
     ''' collection holds the member, the result is ms.Count, not -1.
     ''' </summary>
     Public Function GetMembersIndex(ByRef ms As MemberSet) As Integer
-        Dim result As Integer = -1
         Dim i As Integer
         For i = 0 To ms.Count - 1
-            If ms(i).FindByID(CurrentMember().ID) Is Nothing = False Then
+            If ms(i).FindByID(CurrentMember().ID) IsNot Nothing Then
                 Exit For
             End If
         Next
-        result = i
-        Return result
+        Return i
     End Function
 End Class

@@ -35,9 +35,7 @@ Public NotInheritable Class ePivotTableControl
     ''' draws a placeholder box.
     ''' </summary>
     Protected Overrides Sub RenderContents(ByVal output As HtmlTextWriter)
-        Dim str As String
-        str = "<Table  height='100%' width='100%' border='1'><tr><td>ePivotTable</td></tr></Table>"
-        output.Write(str)
+        output.Write("<Table  height='100%' width='100%' border='1'><tr><td>ePivotTable</td></tr></Table>")
     End Sub
 
 
