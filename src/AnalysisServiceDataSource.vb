@@ -57,9 +57,9 @@ Public NotInheritable Class AnalysisServiceDataSource
         ' A Nothing connection is ignored, so calling Close does no harm when no connection was
         ' made.
         If Not (Connection Is Nothing) Then
-            ' Late-bound check. 1 is ConnectionState.Open, so only an open connection is closed
-            ' and a closed or broken one is left alone.
-            If Connection.State = 1 Then
+            ' Late-bound check: only an open connection is closed, and a closed or broken one is
+            ' left alone.
+            If Connection.State = Data.ConnectionState.Open Then
                 Connection.Close()
             End If
         End If

@@ -3,14 +3,14 @@
 ' file named by "Data Source" in the connection string (see Sales.cube.xml).
 
 ''' <summary>
-''' Opens the cube file named by the connection string. 1 is ConnectionState.Open, 0 Closed.
+''' Opens the cube file named by the connection string.
 ''' </summary>
 Public Class AdomdConnection
 
     Public Property ConnectionString As String
 
-    Private _State As Integer
-    Public ReadOnly Property State As Integer
+    Private _State As Data.ConnectionState
+    Public ReadOnly Property State As Data.ConnectionState
         Get
             Return _State
         End Get
@@ -25,11 +25,11 @@ Public Class AdomdConnection
 
     Public Sub Open()
         _Cubes = New CubeCollection(CubeDef.Load(DataSource()))
-        _State = 1
+        _State = Data.ConnectionState.Open
     End Sub
 
     Public Sub Close()
-        _State = 0
+        _State = Data.ConnectionState.Closed
         SubCubes.Clear()
     End Sub
 

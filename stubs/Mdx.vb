@@ -85,7 +85,7 @@ Friend NotInheritable Class MdxEngine
     Private ReadOnly _Measures As New List(Of Member)
 
     Private Sub New(ByVal connection As AdomdConnection, ByVal text As String)
-        If connection Is Nothing OrElse connection.State <> 1 Then Throw New InvalidOperationException("The connection is not open.")
+        If connection Is Nothing OrElse connection.State <> Data.ConnectionState.Open Then Throw New InvalidOperationException("The connection is not open.")
         _Connection = connection
         _Tokens = Tokenize(text)
     End Sub
