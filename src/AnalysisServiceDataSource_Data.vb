@@ -93,12 +93,12 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 	Private Function GetCellSetMDX(ByRef fw As PivotTable, ByVal row As Integer, ByVal col As Integer, ByVal blnData As Boolean) As String
 
-		Dim strMDXFilte, strRow, strCol, strMeasures, strPreMem As String
+		Dim strMDXFilter, strRow, strCol, strMeasures, strPreMem As String
 		Dim colMems, rowMems As MemberCollection
 		Dim colDim, rowDim As Dimension
         Dim pos As Integer
         Dim mdx As String = ""
-		Dim ResulMembers As String = ""
+		Dim ResultMembers As String = ""
 
 		strPreMem = ""
 		strCol = ""
@@ -127,7 +127,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 			strCol = GetMdxPreDimension(colMems(0))
 
 		End If
-		ResulMembers = GetMembersMDX()
+		ResultMembers = GetMembersMDX()
 
 		strRow = "Hierarchize(Distinct(Exists(" & GetAxisMDX(rowDim, rowMems, strPreMem) & "," & GetAxisFilterMDX(fw.RowDimensionTree.Dimensions(row)) & "))"
 		' The ",post" lands as Hierarchize's second argument, giving
@@ -141,7 +141,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 		strCol &= IIf(Not fw.ColDimensionTree.Dimensions(col).Beforetotal And blnData, ",post", "") & ")"
 		If Not _ept.ShowEmptyCols Then strCol = " Non Empty " & strCol
 
-		strMDXFilte = GetFilterMDX()
+		strMDXFilter = GetFilterMDX()
 		' Cell sets are stored row-major per dimension pair. With 2 column dimensions, row 1 and
 		' col 0 give index 2. FillData uses the same formula, so both must change together.
 		pos = row * fw.ColDimensionTree.Dimensions.Count + col
@@ -151,13 +151,13 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 			strMeasures = ""
 		End If
 
-		If ResulMembers <> "" Or _ds.SubMDXForWith <> "" Then
-			mdx &= "With " & vbCrLf & _ds.SubMDXForWith & vbCrLf & ResulMembers & vbCrLf
+		If ResultMembers <> "" Or _ds.SubMDXForWith <> "" Then
+			mdx &= "With " & vbCrLf & _ds.SubMDXForWith & vbCrLf & ResultMembers & vbCrLf
 		End If
 		mdx &= " Select " & strRow & " on rows,"
 		mdx &= vbCrLf & strCol & " on columns " & vbCrLf & strMeasures
 		mdx &= vbCrLf & " From [" & _CubeName & "]" & vbCrLf
-		If strMDXFilte <> "" Then mdx &= "Where (" & strMDXFilte & ")" & vbCrLf
+		If strMDXFilter <> "" Then mdx &= "Where (" & strMDXFilter & ")" & vbCrLf
 		' ASCellToeptCell reads FORE_COLOR and BACK_COLOR, so they must stay in this list.
 		mdx &= "CELL PROPERTIES VALUE, FORMATTED_VALUE, FORE_COLOR, BACK_COLOR" & vbCrLf
 		Return mdx

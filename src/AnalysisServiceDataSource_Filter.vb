@@ -25,10 +25,10 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 	''' and 102, so the caller must leave that range unused.
 	''' </summary>
 	Public Function GetChildren(ByRef mem As SysaLio.Pivot.Member, ByVal BaseID As Integer) As MemberCollection
-		Dim Connction As Object = Me._ds.Open()
+		Dim Connection As Object = Me._ds.Open()
 		Try
 			' A member that cannot be found in the cube gives no children.
-			Dim asMem As Microsoft.AnalysisServices.AdomdClient.Member = eptMemberToAsMember(mem, Connction)
+			Dim asMem As Microsoft.AnalysisServices.AdomdClient.Member = eptMemberToAsMember(mem, Connection)
 			Dim asMems As Microsoft.AnalysisServices.AdomdClient.MemberCollection = If(asMem Is Nothing, Nothing, asMem.GetChildren)
 
 			Dim i As Integer
@@ -47,7 +47,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 			Next
 			Return mems
 		Finally
-			Me._ds.Close(Connction)
+			Me._ds.Close(Connection)
 		End Try
 	End Function
 
@@ -57,7 +57,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 	''' skipped.
 	''' </summary>
 	Public Function GetFilterTree(ByRef objDimension As SysaLio.Pivot.Dimension, ByRef FilterMembers As MemberCollection) As MemberCollection
-		Dim Connction As Object = Me._ds.Open()
+		Dim Connection As Object = Me._ds.Open()
 		Try
 			Dim asMem As Microsoft.AnalysisServices.AdomdClient.Member
 			Dim asMems As Microsoft.AnalysisServices.AdomdClient.MemberCollection
@@ -65,7 +65,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 
 			Dim fm As SysaLio.Pivot.Member
 			For Each fm In FilterMembers
-				asMem = eptMemberToAsMember(fm, Connction)
+				asMem = eptMemberToAsMember(fm, Connection)
 				If Not asMem Is Nothing Then
 					objFilterMems.Add(asMem)
 				End If
@@ -85,11 +85,11 @@ Friend NotInheritable Class AnalysisServiceDataSource_Filter
 				Loop
 			Next
 
-			asMems = Connction.Cubes(_CubeName).Dimensions(objDimension.Name).Hierarchies(objDimension.Hierarchy).Levels(0).GetMembers
+			asMems = Connection.Cubes(_CubeName).Dimensions(objDimension.Name).Hierarchies(objDimension.Hierarchy).Levels(0).GetMembers
 
 			Return CreateFilterTree(asMems, arrExpandMembers, objDimension)
 		Finally
-			Me._ds.Close(Connction)
+			Me._ds.Close(Connection)
 		End Try
 	End Function
 

@@ -20,7 +20,7 @@ Public MustInherit Class DataSource
 	''' </summary>
 	Friend MustOverride Function Open() As Object
 
-	Friend MustOverride Sub Close(ByRef Connction As Object)
+	Friend MustOverride Sub Close(ByRef Connection As Object)
 
 	Friend MustOverride Function GetChildren(ByRef mem As Member, ByVal BaseID As Integer, ByRef ept As PivotTable) As MemberCollection
 

@@ -49,8 +49,8 @@ End Function
 ''' <remarks></remarks>
 Private Function GeteptTable() As Table
 Dim eptTable As New System.Web.UI.WebControls.Table
-Dim EditFiliter As New DisplayFilter(Me._ept)
-Dim FilterTable As Table = EditFiliter.ToTable
+Dim EditFilter As New DisplayFilter(Me._ept)
+Dim FilterTable As Table = EditFilter.ToTable
 FilterTable.CssClass = _ept.FilterRegionCssClass
 eptTable.Rows.Add(New TableRow)
 eptTable.Rows(eptTable.Rows.Count - 1).Cells.Add(New TableCell)
@@ -84,13 +84,13 @@ rdt.ShrinkImageURL = Me.ShrinkImageURL
 Dim colDimensionTable As Table = cdt.ToTable
 Dim rowDimensionTable As Table = rdt.ToTable
 Dim dataSetTable As Table = srt.ToTable
-Dim connerTable As Table
+Dim cornerTable As Table
 intColDimensionTableStartRowIndex = colDimensionTable.Rows.Count
 intRowDimensionTableStartColIndex = mdlTable.TableColumns(rowDimensionTable)
-'the start position to render row dimension table,mean that numbers of columns in conner table
+'the start position to render row dimension table,mean that numbers of columns in corner table
 
-connerTable = CreateLeftTopEmptyTable(intColDimensionTableStartRowIndex - 1, intRowDimensionTableStartColIndex)
-Dim c2r As Table = mdlTable.JoinTable(connerTable, rowDimensionTable, EnumJoinType.emRow)
+cornerTable = CreateLeftTopEmptyTable(intColDimensionTableStartRowIndex - 1, intRowDimensionTableStartColIndex)
+Dim c2r As Table = mdlTable.JoinTable(cornerTable, rowDimensionTable, EnumJoinType.emRow)
 Dim col As Table = mdlTable.JoinTable(colDimensionTable, dataSetTable, EnumJoinType.emRow)
 Dim ept As Table = mdlTable.JoinTable(c2r, col, EnumJoinType.emCol)
 

@@ -69,7 +69,7 @@ Friend NotInheritable Class DisplayColDimensionTable
             Dim objCell As TableCell
             ' --首先添加合计节点
             If Me._mems.Dimension.Beforetotal AndAlso ParentMember IsNot Nothing Then
-                objCell = objDCDM.GetColDimensinMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
+                objCell = objDCDM.GetColDimensionMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
                 t.Rows(mems(0).Depth - 1).Cells.Add(objCell)
             End If
 
@@ -90,7 +90,7 @@ Friend NotInheritable Class DisplayColDimensionTable
 
             ' --末尾添加合计节点
             If Me._mems.Dimension.Beforetotal = False AndAlso ParentMember IsNot Nothing Then
-                objCell = objDCDM.GetColDimensinMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
+                objCell = objDCDM.GetColDimensionMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
                 t.Rows(mems(0).Depth - 1).Cells.Add(objCell)
             End If
 

@@ -150,7 +150,7 @@ Partial Friend NotInheritable Class DisplayCell_DimensionMember
 		Return ids
 	End Function
 
-	Public Function GetRowDimensinMemberSubTotalCell(ByRef mem As Member, ByRef objept As ePivotTableControl, ByRef objMeasures As MeasureCollection) As TableCell
+	Public Function GetRowDimensionMemberSubTotalCell(ByRef mem As Member, ByRef objept As ePivotTableControl, ByRef objMeasures As MeasureCollection) As TableCell
 		Dim ids As New TableCell
 		Dim MeasureCount As Integer
 		MeasureCount = 1
@@ -166,7 +166,7 @@ Partial Friend NotInheritable Class DisplayCell_DimensionMember
 		Return ids
 	End Function
 
-	Public Function GetColDimensinMemberSubTotalCell(ByRef mem As Member, ByRef objept As ePivotTableControl, ByRef objMeasures As MeasureCollection) As TableCell
+	Public Function GetColDimensionMemberSubTotalCell(ByRef mem As Member, ByRef objept As ePivotTableControl, ByRef objMeasures As MeasureCollection) As TableCell
 		Dim ids As New TableCell
 		Dim MeasureCount As Integer
 		MeasureCount = 1

@@ -86,7 +86,7 @@ Friend NotInheritable Class DisplayRowDimensionTable
             Dim objCell As TableCell
             ' --首先添加合计节点
             If Me._SingleColumn = False And Me._mems.Dimension.Beforetotal AndAlso ParentMember IsNot Nothing Then
-                objCell = objDCDM.GetRowDimensinMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
+                objCell = objDCDM.GetRowDimensionMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
                 t.Rows(t.Rows.Count - 1).Cells.Add(objCell)
                 t.Rows.Add(New TableRow)
             End If
@@ -106,7 +106,7 @@ Friend NotInheritable Class DisplayRowDimensionTable
 
             ' --末尾添加合计节点
             If Me._SingleColumn = False And Me._mems.Dimension.Beforetotal = False AndAlso ParentMember IsNot Nothing Then
-                objCell = objDCDM.GetRowDimensinMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
+                objCell = objDCDM.GetRowDimensionMemberSubTotalCell(ParentMember, Me._ept, Me._Measures)
                 t.Rows(t.Rows.Count - 1).Cells.Add(objCell)
                 t.Rows.Add(New TableRow)
             End If

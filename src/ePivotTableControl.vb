@@ -399,15 +399,15 @@ Public NotInheritable Class ePivotTableControl
 
     End Sub
 
-    Private Function GetFilterDimensionByID(ByVal DimensinID As Integer) As Dimension
+    Private Function GetFilterDimensionByID(ByVal DimensionID As Integer) As Dimension
         Dim mDimension As Dimension
         ' Search order is filter, then row, then column dimensions; Nothing if the ID is in none
         ' of them.
-        mDimension = Me.PivotTable.FilterDimensions.GetByDimensionID(DimensinID)
+        mDimension = Me.PivotTable.FilterDimensions.GetByDimensionID(DimensionID)
         If mDimension Is Nothing Then
-            mDimension = Me.PivotTable.RowDimensionTree.Dimensions.GetByDimensionID(DimensinID)
+            mDimension = Me.PivotTable.RowDimensionTree.Dimensions.GetByDimensionID(DimensionID)
             If mDimension Is Nothing Then
-                mDimension = Me.PivotTable.ColDimensionTree.Dimensions.GetByDimensionID(DimensinID)
+                mDimension = Me.PivotTable.ColDimensionTree.Dimensions.GetByDimensionID(DimensionID)
             End If
         End If
         Return mDimension
