@@ -91,7 +91,7 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 #Region "MDX Query"
 
-	Private Function GetCellSetMDX(ByRef fw As PivotTable, ByVal row As Integer, ByVal col As Integer, ByVal blnData As Boolean) As String
+	Private Function GetCellSetMDX(ByRef ept As PivotTable, ByVal row As Integer, ByVal col As Integer, ByVal blnData As Boolean) As String
 
 		Dim strMDXFilter, strRow, strCol, strMeasures, strPreMem As String
 		Dim colMems, rowMems As MemberCollection
@@ -102,26 +102,26 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 		strPreMem = ""
 		strCol = ""
-		If fw.RowDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
-			rowMems = fw.RowDimensionTree.MemberSet(row)
-			rowDim = fw.RowDimensionTree.Dimensions(row)
+		If ept.RowDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
+			rowMems = ept.RowDimensionTree.MemberSet(row)
+			rowDim = ept.RowDimensionTree.Dimensions(row)
 		Else
 			' Clone then Clear gives an empty collection of the same kind as the current member's
 			' siblings, holding only that member. rowDim stays Nothing here, so GetAxisMDX skips
 			' its root block and expands just this member.
-			rowMems = fw.RowDimensionTree.MemberSet.RootMember.CurrentMember.ParentMembers.Clone
+			rowMems = ept.RowDimensionTree.MemberSet.RootMember.CurrentMember.ParentMembers.Clone
 			rowMems.Clear()
-			rowMems.Add(fw.RowDimensionTree.MemberSet.RootMember.CurrentMember)
+			rowMems.Add(ept.RowDimensionTree.MemberSet.RootMember.CurrentMember)
 			strPreMem = GetMdxPreDimension(rowMems(0))
 		End If
 
-		If fw.ColDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
-			colMems = fw.ColDimensionTree.MemberSet(col)
-			colDim = fw.ColDimensionTree.Dimensions(col)
+		If ept.ColDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
+			colMems = ept.ColDimensionTree.MemberSet(col)
+			colDim = ept.ColDimensionTree.Dimensions(col)
 		Else
-			colMems = fw.ColDimensionTree.MemberSet.RootMember.CurrentMember.ParentMembers.Clone
+			colMems = ept.ColDimensionTree.MemberSet.RootMember.CurrentMember.ParentMembers.Clone
 			colMems.Clear()
-			colMems.Add(fw.ColDimensionTree.MemberSet.RootMember.CurrentMember)
+			colMems.Add(ept.ColDimensionTree.MemberSet.RootMember.CurrentMember)
 			' strCol holds the column pre-dimension only until it is overwritten with the column
 			' axis below.
 			strCol = GetMdxPreDimension(colMems(0))
@@ -129,24 +129,24 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 		End If
 		ResultMembers = GetMembersMDX()
 
-		strRow = "Hierarchize(Distinct(Exists(" & GetAxisMDX(rowDim, rowMems, strPreMem) & "," & GetAxisFilterMDX(fw.RowDimensionTree.Dimensions(row)) & "))"
+		strRow = "Hierarchize(Distinct(Exists(" & GetAxisMDX(rowDim, rowMems, strPreMem) & "," & GetAxisFilterMDX(ept.RowDimensionTree.Dimensions(row)) & "))"
 		' The ",post" lands as Hierarchize's second argument, giving
 		' Hierarchize(Distinct(Exists(axis, filter)), post), so children come before parents. Only
 		' the data query uses it, and only when the total goes after. The layout query keeps
 		' parent-first order, so cells find their row member by unique name, not by position.
-		strRow &= IIf(Not fw.RowDimensionTree.Dimensions(row).Beforetotal And blnData, ",post", "") & ")"
+		strRow &= IIf(Not ept.RowDimensionTree.Dimensions(row).Beforetotal And blnData, ",post", "") & ")"
 		If Not _ept.ShowEmptyRows Then strRow = " Non Empty " & strRow
 
-		strCol = "Hierarchize(Distinct(Exists(" & GetAxisMDX(colDim, colMems, strCol) & "," & GetAxisFilterMDX(fw.ColDimensionTree.Dimensions(col)) & "))"
-		strCol &= IIf(Not fw.ColDimensionTree.Dimensions(col).Beforetotal And blnData, ",post", "") & ")"
+		strCol = "Hierarchize(Distinct(Exists(" & GetAxisMDX(colDim, colMems, strCol) & "," & GetAxisFilterMDX(ept.ColDimensionTree.Dimensions(col)) & "))"
+		strCol &= IIf(Not ept.ColDimensionTree.Dimensions(col).Beforetotal And blnData, ",post", "") & ")"
 		If Not _ept.ShowEmptyCols Then strCol = " Non Empty " & strCol
 
 		strMDXFilter = GetFilterMDX()
 		' Cell sets are stored row-major per dimension pair. With 2 column dimensions, row 1 and
 		' col 0 give index 2. FillData uses the same formula, so both must change together.
-		pos = row * fw.ColDimensionTree.Dimensions.Count + col
-		If fw.DataSet.CellSets(pos).Measures.Count > 0 Then
-			strMeasures = "," & GetMeasuresMDX(fw.DataSet.CellSets(pos).Measures) & " on Pages"
+		pos = row * ept.ColDimensionTree.Dimensions.Count + col
+		If ept.DataSet.CellSets(pos).Measures.Count > 0 Then
+			strMeasures = "," & GetMeasuresMDX(ept.DataSet.CellSets(pos).Measures) & " on Pages"
 		Else
 			strMeasures = ""
 		End If
@@ -164,13 +164,13 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 	End Function
 
-	Private Function GetCreateSubCubeMDX(ByRef fw As PivotTable, ByVal row As Integer, ByVal col As Integer) As String
+	Private Function GetCreateSubCubeMDX(ByRef ept As PivotTable, ByVal row As Integer, ByVal col As Integer) As String
 		Dim mdx As String = ""
 
 		mdx &= "Create SubCube [" & _CubeName & "] as " & vbCrLf
 		mdx &= "Select " & vbCrLf
-		mdx &= GetAxisFilterMDX(fw.RowDimensionTree.Dimensions(row)) & " on rows " & vbCrLf
-		mdx &= "," & GetAxisFilterMDX(fw.ColDimensionTree.Dimensions(col)) & " on columns " & vbCrLf
+		mdx &= GetAxisFilterMDX(ept.RowDimensionTree.Dimensions(row)) & " on rows " & vbCrLf
+		mdx &= "," & GetAxisFilterMDX(ept.ColDimensionTree.Dimensions(col)) & " on columns " & vbCrLf
 		mdx &= "From [" & _CubeName & "]" & vbCrLf
 		Return mdx
 
@@ -422,38 +422,38 @@ Friend NotInheritable Class AnalysisServiceDataSource_Data
 
 #Region "FillData"
 
-    Private Sub FillData(ByRef cst As Object, ByRef fw As PivotTable, ByVal row As Integer, ByVal col As Integer, ByRef cst_Data As Object)
+    Private Sub FillData(ByRef cst As Object, ByRef ept As PivotTable, ByVal row As Integer, ByVal col As Integer, ByRef cst_Data As Object)
 
 		Dim rootMem As Member
 		Dim mems As MemberCollection
 
 		' Axes(1) holds the rows and Axes(0) the columns, matching the "on rows" / "on columns"
 		' clauses of the query.
-		mems = AxisToMembers(cst.Axes(1), fw.RowDimensionTree.Dimensions(row), fw.RowDimensionTree.MemberSet.RootMember.CurrentMember)
+		mems = AxisToMembers(cst.Axes(1), ept.RowDimensionTree.Dimensions(row), ept.RowDimensionTree.MemberSet.RootMember.CurrentMember)
 
-		If fw.RowDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
-			fw.RowDimensionTree.MemberSet(row) = mems
+		If ept.RowDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
+			ept.RowDimensionTree.MemberSet(row) = mems
 		Else
 			' With a current member, only its children are replaced, taken from the same-named
 			' member in the result. If none matches, the tree is left as is.
-			rootMem = mems.FindByUniqueName(fw.RowDimensionTree.MemberSet.RootMember.CurrentMember.UniqueName)
+			rootMem = mems.FindByUniqueName(ept.RowDimensionTree.MemberSet.RootMember.CurrentMember.UniqueName)
 			If Not rootMem Is Nothing Then
-				fw.RowDimensionTree.MemberSet.RootMember.CurrentMember.Children = rootMem.Children
+				ept.RowDimensionTree.MemberSet.RootMember.CurrentMember.Children = rootMem.Children
 			End If
 		End If
 
-		mems = AxisToMembers(cst.Axes(0), fw.ColDimensionTree.Dimensions(col), fw.ColDimensionTree.MemberSet.RootMember.CurrentMember)
+		mems = AxisToMembers(cst.Axes(0), ept.ColDimensionTree.Dimensions(col), ept.ColDimensionTree.MemberSet.RootMember.CurrentMember)
 
-		If fw.ColDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
-			fw.ColDimensionTree.MemberSet(col) = mems
+		If ept.ColDimensionTree.MemberSet.RootMember.CurrentMember Is Nothing Then
+			ept.ColDimensionTree.MemberSet(col) = mems
 		Else
-			rootMem = mems.FindByUniqueName(fw.ColDimensionTree.MemberSet.RootMember.CurrentMember.UniqueName)
+			rootMem = mems.FindByUniqueName(ept.ColDimensionTree.MemberSet.RootMember.CurrentMember.UniqueName)
 			If Not rootMem Is Nothing Then
-				fw.ColDimensionTree.MemberSet.RootMember.CurrentMember.Children = rootMem.Children
+				ept.ColDimensionTree.MemberSet.RootMember.CurrentMember.Children = rootMem.Children
 			End If
 
 		End If
-        CreateCellSet(fw.DataSet.CellSets(row * fw.ColDimensionTree.Dimensions.Count + col), cst_Data, row)
+        CreateCellSet(ept.DataSet.CellSets(row * ept.ColDimensionTree.Dimensions.Count + col), cst_Data, row)
 
     End Sub
 
