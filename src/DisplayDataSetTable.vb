@@ -19,7 +19,7 @@ Friend NotInheritable Class DisplayDataSetTable
         '该数据集是在CellSetTable层次的数据集，而非数据层次
         '行数只计算最后一层次子维度的数量，所以总行数不能大于子维度数。
         Dim objTable As Table, objLastTable As Table
-        Dim objTRmeasures As TableRow
+        Dim objTRTitle As TableRow
         Dim objCellSetTable As DisplayCellSetTable, objCSTable As Table
 
         ' With no drill-in, every dimension is rendered. Otherwise the range narrows to the index
@@ -59,11 +59,11 @@ Friend NotInheritable Class DisplayDataSetTable
             Else
                 ' Each later row header block starts with its own title row, so an empty row of
                 ' the same width goes on top here to keep the values aligned with their headers.
-                objTRmeasures = New TableRow
-                objTRmeasures.Cells.Add(New TableCell)
-                objTRmeasures.Cells(0).ColumnSpan = mdlTable.TableColumns(objTable)
-                objTRmeasures.Cells(0).CssClass = Me._ept.RowDimensionTitleCssClass
-                objTable.Rows.AddAt(0, objTRmeasures)
+                objTRTitle = New TableRow
+                objTRTitle.Cells.Add(New TableCell)
+                objTRTitle.Cells(0).ColumnSpan = mdlTable.TableColumns(objTable)
+                objTRTitle.Cells(0).CssClass = Me._ept.RowDimensionTitleCssClass
+                objTable.Rows.AddAt(0, objTRTitle)
                 objLastTable = mdlTable.JoinTable(objLastTable, objTable, EnumJoinType.emRow)
             End If
         Next
