@@ -37,8 +37,7 @@ Friend NotInheritable Class FilterTree
             If objMem.HasDimensionChild Then objNode.PopulateOnDemand = True
             nodes.Add(objNode)
 
-            If Me._InitCheckBox Then
-            Else
+            If Not Me._InitCheckBox Then
                 ' Without initial check state, a node copies its parent's check state, so children
                 ' loaded on demand under a checked node start checked. Root nodes have no parent
                 ' and keep the default.
